@@ -42,35 +42,16 @@ Public Class ConnectionTests
     End Sub
 
     <Theory>
-    <InlineData("127.0.0.1", "", "DB Name.が未設定です.")>
-    <InlineData("localhost", "postgres", "Host Name.がIPAddressとして正しくありません.")>
-    Public Sub Connect_RefusesBadInputWithAMessageAndAnErrorLine(strHost As String, strDb As String, strMsg As String)
+    <InlineData("127.0.0.1", "", PASSWORD, "DB Name.が未設定です.")>
+    <InlineData("localhost", "postgres", PASSWORD, "Host Name.がIPAddressとして正しくありません.")>
+    <InlineData("127.0.0.1", "postgres", "wrong", "NPGConnection.でエラーがありました.")>
+    Public Sub Connect_RefusesBadInputOrAFailedLoginWithAMessageAndAnErrorLine(strHost As String, strDb As String, strPassword As String, strMsg As String)
         Using objForm = OpenForm(), objAnswer As New DialogAnswer(DialogResult.OK)
-            objForm.txtNpgSQLHostName.Text = strHost
-            objForm.txtNpgSQLUserName.Text = USER
-            objForm.txtNpgSQLPassword.Text = PASSWORD
-            objForm.txtNpgSQLDbName.Text = strDb
-            objForm.cmdPostgreSQLConnect.PerformClick()
+            Connect(objForm, strDb, strHost, strPassword)
 
             Assert.Equal(1, objAnswer.Count)
             Assert.Contains("[ERROR] : " & strMsg, LogText(objForm))
             Assert.True(objForm.panPostgreSQL.Enabled)
-            Assert.False(objForm.panRebuild.Enabled)
-            Assert.Empty(objForm.lstDbList.Items)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub Connect_WithAWrongPasswordIsAnErrorLineNotACrash()
-        Using objForm = OpenForm(), objAnswer As New DialogAnswer(DialogResult.OK)
-            objForm.txtNpgSQLHostName.Text = HOST
-            objForm.txtNpgSQLUserName.Text = USER
-            objForm.txtNpgSQLPassword.Text = "wrong"
-            objForm.txtNpgSQLDbName.Text = "postgres"
-            objForm.cmdPostgreSQLConnect.PerformClick()
-
-            Assert.Equal(1, objAnswer.Count)
-            Assert.Contains("[ERROR] : NPGConnection.でエラーがありました.", LogText(objForm))
             Assert.False(objForm.panRebuild.Enabled)
             Assert.Empty(objForm.lstDbList.Items)
         End Using

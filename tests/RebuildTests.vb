@@ -14,6 +14,16 @@ Public Class RebuildTests
         End Using
     End Function
 
+    ''' <summary>Connects, answers Yes to 再構築 and returns the log.</summary>
+    Private Shared Function RebuildLog(ByVal bolExecute As Boolean) As String
+        Using objForm = OpenForm()
+            Connect(objForm)
+            objForm.chkExecuteSQL.Checked = bolExecute
+            Rebuild(objForm, DialogResult.Yes)
+            Return LogText(objForm)
+        End Using
+    End Function
+
     Private Shared Function Script() As String
         Return ReadSjis(Directory.GetFiles(AppFile("SQL"), "SQL_dormetec_*.txt").Max())
     End Function
@@ -65,16 +75,10 @@ Public Class RebuildTests
         Seed(IMPORT_TWO)
         Dim objOid As Object = TableOid()
 
-        Using objForm = OpenForm()
-            Connect(objForm)
-            objForm.chkExecuteSQL.Checked = True
-            Rebuild(objForm, DialogResult.Yes)
-
-            Dim strLog As String = LogText(objForm)
-            Assert.EndsWith("再構築が成功しました.(完全一致)", strLog)
-            Assert.Contains("password '****'", strLog)
-            Assert.DoesNotContain("password 'dormetest'", strLog)
-        End Using
+        Dim strLog As String = RebuildLog(True)
+        Assert.EndsWith("再構築が成功しました.(完全一致)", strLog)
+        Assert.Contains("password '****'", strLog)
+        Assert.DoesNotContain("password 'dormetest'", strLog)
 
         Assert.NotEqual(objOid, TableOid())
         Assert.Equal(2L, Query("fdw_local", "SELECT COUNT(*) FROM v_goods"))
@@ -86,11 +90,7 @@ Public Class RebuildTests
     Public Sub FullServer_ImportsWithoutLimitTo()
         Seed("")
 
-        Using objForm = OpenForm()
-            Connect(objForm)
-            Rebuild(objForm, DialogResult.Yes)
-            Assert.Contains("FDW Server All Table  : fdw_srv", LogText(objForm))
-        End Using
+        Assert.Contains("FDW Server All Table  : fdw_srv", RebuildLog(False))
 
         Assert.Contains("IMPORT FOREIGN SCHEMA public" & vbCrLf & " FROM SERVER fdw_srv" & vbCrLf & " INTO public;", Script())
         Assert.DoesNotContain("LIMIT TO", Script())
@@ -103,16 +103,10 @@ Public Class RebuildTests
         Seed(IMPORT_TWO, "CREATE FOREIGN TABLE fdw_alias (goods_id int, amount int) SERVER fdw_srv OPTIONS (table_name 'fdw_stock');" &
                          "CREATE VIEW v_alias AS SELECT * FROM fdw_alias;")
 
-        Using objForm = OpenForm()
-            Connect(objForm)
-            objForm.chkExecuteSQL.Checked = True
-            Rebuild(objForm, DialogResult.Yes)
-
-            Dim strLog As String = LogText(objForm)
-            Assert.Contains("[ERROR] : Error   : ", strLog)
-            Assert.Contains("[ERROR] : UnMatch : v:VIEW" & vbTab & "public" & vbTab & "v_alias", strLog)
-            Assert.Contains("[ERROR] : 再構築による、不一致が 3 件 ありました.", strLog)
-        End Using
+        Dim strLog As String = RebuildLog(True)
+        Assert.Contains("[ERROR] : Error   : ", strLog)
+        Assert.Contains("[ERROR] : UnMatch : v:VIEW" & vbTab & "public" & vbTab & "v_alias", strLog)
+        Assert.Contains("[ERROR] : 再構築による、不一致が 3 件 ありました.", strLog)
 
         Assert.Equal(1L, Query("fdw_local", "SELECT COUNT(*) FROM v_goods_orders"))
         Dim strErr As String = ReadSjis(Directory.GetFiles(AppFile("LogErr")).Single())
@@ -125,11 +119,7 @@ Public Class RebuildTests
         Seed(IMPORT_TWO)
         File.WriteAllText(AppFile("Debug.txt"), "")
 
-        Using objForm = OpenForm()
-            Connect(objForm)
-            Rebuild(objForm, DialogResult.Yes)
-            Assert.Contains("[INFO]  : SQL文のみ作成をしました.", LogText(objForm))
-        End Using
+        Assert.Contains("[INFO]  : SQL文のみ作成をしました.", RebuildLog(False))
 
         Assert.Contains("pg_views", ReadSjis(Directory.GetFiles(AppFile("Log"), "sql_NPGGetFDWobject_01_*.txt").Single()))
         Assert.Single(Directory.GetFiles(AppFile("Log"), "sql_NPGGetFDWobject_04_*.txt"))

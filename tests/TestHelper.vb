@@ -97,11 +97,14 @@ Module TestHelper
         Return objForm
     End Function
 
-    Public Sub Connect(ByVal objForm As dormeTec.frmMain, Optional ByVal strDb As String = "fdw_local")
-        objForm.txtNpgSQLHostName.Text = HOST
+    Public Sub Connect(ByVal objForm As dormeTec.frmMain, _
+                       Optional ByVal strDb As String = "fdw_local", _
+                       Optional ByVal strHost As String = HOST, _
+                       Optional ByVal strPassword As String = PASSWORD)
+        objForm.txtNpgSQLHostName.Text = strHost
         objForm.txtNpgSQLPort.Text = "5432"
         objForm.txtNpgSQLUserName.Text = USER
-        objForm.txtNpgSQLPassword.Text = PASSWORD
+        objForm.txtNpgSQLPassword.Text = strPassword
         objForm.txtNpgSQLDbName.Text = strDb
         objForm.cmdPostgreSQLConnect.PerformClick()
     End Sub
