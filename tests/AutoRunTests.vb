@@ -83,7 +83,7 @@ Public Class AutoRunTests
             Environment.SetEnvironmentVariable("PATH", strPath)
         End Try
 
-        Assert.Equal({AppFile("SQL"), AppFile("Log")}, File.ReadAllLines(strOut).OrderByDescending(Function(x) x.EndsWith("SQL")))
+        Assert.Equal({AppFile("Log"), AppFile("SQL")}, File.ReadAllLines(strOut).OrderBy(Function(x) x, StringComparer.Ordinal))
         Assert.True(Directory.Exists(AppFile("SQL")))
     End Sub
 End Class

@@ -115,7 +115,7 @@ Module TestHelper
 
     ''' <summary>
     ''' Answers every message box that opens over the window with the given result,
-    ''' so nothing waits for a person. Returns the number of boxes answered so far.
+    ''' so nothing waits for a person. Count is the number of boxes answered so far.
     ''' </summary>
     Public Class DialogAnswer
         Implements IDisposable
