@@ -1696,10 +1696,15 @@ NextMapping:
 
                 ' With several mapping rows, later rows overwrite the user and password set by
                 ' earlier ones. The entry is kept only when both values end up non-empty.
+                ' A login that is not a superuser reads NULL options for other users' mappings.
                 While NpgData.Read()
                     infNpgSrc.strFDW_MAP_ServerName = objSvr(intLoop).Host
                     infNpgSrc.strFDW_MAP_UserName = pIn2String(NpgData("usename"), False, "", False)
                     infNpgSrc.strDbOwner = strOwner
+
+                    If IsDBNull(NpgData("umoptions")) Then
+                        Continue While
+                    End If
 
                     strOption = CType(NpgData("umoptions"), String())
 

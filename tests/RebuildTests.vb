@@ -87,6 +87,24 @@ Public Class RebuildTests
     End Sub
 
     <Fact>
+    Public Sub OwnerNotSuperuser_RebuildsASecondTime()
+        ' The usual owner of a database: a login that is not a superuser. The first rebuild maps
+        ' every superuser too, and the owner reads NULL options for those mappings.
+        Query("postgres", "DO $$BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = 'dormeowner') THEN CREATE ROLE dormeowner LOGIN PASSWORD 'dormeowner'; END IF; END$$")
+        Seed(IMPORT_TWO, strOwner:="dormeowner")
+
+        Using objForm = OpenForm()
+            Connect(objForm, strPassword:="dormeowner", strUser:="dormeowner")
+            objForm.chkExecuteSQL.Checked = True
+            Rebuild(objForm, DialogResult.Yes)
+            Rebuild(objForm, DialogResult.Yes)
+            Assert.EndsWith("再構築が成功しました.(完全一致)", LogText(objForm))
+        End Using
+
+        Assert.Equal("pen", Query("fdw_local", "SELECT name FROM v_goods_orders WHERE qty = 5"))
+    End Sub
+
+    <Fact>
     Public Sub FullServer_ImportsWithoutLimitTo()
         Seed("")
 

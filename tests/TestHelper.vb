@@ -63,20 +63,23 @@ Module TestHelper
 
     ''' <summary>
     ''' A remote database with three tables, and fdw_local with a server pointing at it, a user
-    ''' mapping, the imported tables, a view over one foreign table and a view joining two.
+    ''' mapping, the imported tables, a view over one foreign table and a view joining two, all
+    ''' owned by strOwner.
     ''' </summary>
-    Public Sub Seed(ByVal strImport As String, Optional ByVal strExtra As String = "")
+    Public Sub Seed(ByVal strImport As String, Optional ByVal strExtra As String = "", Optional ByVal strOwner As String = USER)
         NpgsqlConnection.ClearAllPools()
         Query("postgres", "DROP DATABASE IF EXISTS fdw_local WITH (FORCE)")
         Query("postgres", "DROP DATABASE IF EXISTS fdw_remote WITH (FORCE)")
         Query("postgres", "CREATE DATABASE fdw_remote")
-        Query("postgres", "CREATE DATABASE fdw_local")
+        Query("postgres", "CREATE DATABASE fdw_local OWNER " & strOwner)
         Query("fdw_remote", "CREATE TABLE fdw_goods (id int PRIMARY KEY, name text);" &
                             "CREATE TABLE fdw_orders (id int, goods_id int, qty int);" &
                             "CREATE TABLE fdw_stock (goods_id int, amount int);" &
                             "INSERT INTO fdw_goods VALUES (1, 'pen'), (2, 'ink');" &
                             "INSERT INTO fdw_orders VALUES (1, 1, 5);")
         Query("fdw_local", "CREATE EXTENSION postgres_fdw;" &
+                           "GRANT USAGE ON FOREIGN DATA WRAPPER postgres_fdw TO " & strOwner & ";" &
+                           "SET ROLE " & strOwner & ";" &
                            "CREATE SERVER fdw_srv FOREIGN DATA WRAPPER postgres_fdw OPTIONS (host '127.0.0.1', dbname 'fdw_remote', port '5432');" &
                            "CREATE USER MAPPING FOR CURRENT_USER SERVER fdw_srv OPTIONS (user '" & USER & "', password '" & PASSWORD & "');" &
                            "IMPORT FOREIGN SCHEMA public " & strImport & " FROM SERVER fdw_srv INTO public;" &
@@ -100,10 +103,11 @@ Module TestHelper
     Public Sub Connect(ByVal objForm As dormeTec.frmMain, _
                        Optional ByVal strDb As String = "fdw_local", _
                        Optional ByVal strHost As String = HOST, _
-                       Optional ByVal strPassword As String = PASSWORD)
+                       Optional ByVal strPassword As String = PASSWORD, _
+                       Optional ByVal strUser As String = USER)
         objForm.txtNpgSQLHostName.Text = strHost
         objForm.txtNpgSQLPort.Text = "5432"
-        objForm.txtNpgSQLUserName.Text = USER
+        objForm.txtNpgSQLUserName.Text = strUser
         objForm.txtNpgSQLPassword.Text = strPassword
         objForm.txtNpgSQLDbName.Text = strDb
         objForm.cmdPostgreSQLConnect.PerformClick()
