@@ -64,15 +64,16 @@ Module basNpgSQL
                                      ) As eRetCode
         Dim NpgConnBuilder As New NpgsqlConnectionStringBuilder
 
-        With NpgConnBuilder
-            .Host = infDb.strHostName
-            .Port = infDb.lngPort
-            .Username = infDb.strUserName
-            .Password = infDb.strPassword
-            .Database = infDb.strDBname
-        End With
-
         Try
+            ' A server without a port option gives port 0, which the builder refuses.
+            With NpgConnBuilder
+                .Host = infDb.strHostName
+                .Port = infDb.lngPort
+                .Username = infDb.strUserName
+                .Password = infDb.strPassword
+                .Database = infDb.strDBname
+            End With
+
             rNpgConn = New NpgsqlConnection(NpgConnBuilder.ConnectionString)
             rNpgConn.Open()
         Catch ex As Exception

@@ -355,7 +355,8 @@ Public Class frmMain
 
         Try
 
-            Dim myBrush As System.Drawing.Brush = New System.Drawing.SolidBrush(lstLog.ForeColor)
+            Dim objForeBrush As System.Drawing.Brush = New System.Drawing.SolidBrush(lstLog.ForeColor)
+            Dim myBrush As System.Drawing.Brush = objForeBrush
             Dim strMMSG As String
 
             e.DrawBackground()
@@ -390,6 +391,7 @@ NoMin:
                                                  e.Bounds.Width, _
                                                  e.Bounds.Height))
             e.DrawFocusRectangle()
+            objForeBrush.Dispose()
 
         Catch ex As Exception
 
@@ -850,15 +852,16 @@ NextRead:
         mINT_NUM_PASSWORD = 3
         mINT_NUM_PORT = 4
 
-        With NpgConnBuilder
-            .Host = strNpgHost
-            .Port = strNpgPort
-            .Username = strNpgUsername
-            .Password = strNpgPassword
-            .Database = strNpgDbName
-        End With
-
         Try
+            ' An empty port box gives port 0, which the builder refuses; the Catch below reports it.
+            With NpgConnBuilder
+                .Host = strNpgHost
+                .Port = strNpgPort
+                .Username = strNpgUsername
+                .Password = strNpgPassword
+                .Database = strNpgDbName
+            End With
+
             mNpgConn = New NpgsqlConnection(NpgConnBuilder.ConnectionString)
             mNpgConn.Open()
 
@@ -912,6 +915,8 @@ NextRead:
         Dim strOptions() As String = Nothing
         Dim strOwer As String = txtNpgSQLUserName.Text.Trim
         Dim strTablelist As New List(Of String)
+        Dim strSchemalist As New List(Of String)
+        Dim NpgConn As New NpgsqlConnection
         Dim intExchCount As Integer = 0
 
         Dim NpgCmd As New NpgsqlCommand
@@ -1203,8 +1208,10 @@ NextRead:
                     infObj.strDbOwner = strOwer
                     rinfObj.Add(infObj)
                     intCntTbl = intCntTbl + 1
-                    ' Lowercased names, used for the SELECT * substitution search below.
+                    ' Lowercased names, used for the SELECT * substitution search below, and
+                    ' their schemas, which qualify the name written there.
                     strTablelist.Add(infObj.strTableName.ToLower)
+                    strSchemalist.Add(infObj.strSchemaName)
                 End While
             End If
 
@@ -1231,12 +1238,12 @@ NextRead:
                     ' Only the text after the first " from " is searched. The first foreign table
                     ' name found as a substring wins, checked in the schema/name order of the
                     ' table query, lowercase and without schema. The view body then becomes "
-                    ' SELECT * FROM <name>;".
+                    ' SELECT * FROM <schema>.<name>;".
                     intExchCount = strOption.IndexOf(" from ")
                     strOption = strOption.Substring(intExchCount)
                     For intLoop01 = 0 To strTablelist.Count - 1
                         If strOption.IndexOf(strTablelist(intLoop01)) = -1 Then Continue For
-                        infObj.strDDL = " SELECT * FROM " & strTablelist(intLoop01) & ";"
+                        infObj.strDDL = " SELECT * FROM " & strSchemalist(intLoop01) & "." & strTablelist(intLoop01) & ";"
                         Exit For
                     Next
                 End If
@@ -1302,8 +1309,8 @@ NextRead:
                     infFDW.intCountFDW = pIn2Number(NpgData("fdw_count"))
 
                     ' PostgreSQL text[] arrives as String(). Each option is "key=value", and the
-                    ' value is the part after "=".
-                    strOptions = CType(NpgData("srvoptions"), String())
+                    ' value is the part after "=". A server without options reads as none.
+                    strOptions = If(IsDBNull(NpgData("srvoptions")), New String() {}, CType(NpgData("srvoptions"), String()))
 
                     For intLoop = 0 To strOptions.Count - 1
                         If intLoop = 0 Then
@@ -1326,7 +1333,9 @@ NextRead:
 
                     infFDW.strServerOption = strOption
 
-                    strOptions = CType(NpgData("user_info"), String())
+                    ' With no user mapping, or only mappings whose options this login cannot read,
+                    ' user_info is NULL and no user or password is read.
+                    strOptions = If(IsDBNull(NpgData("user_info")), New String() {}, CType(NpgData("user_info"), String()))
 
                     For intLoop = 0 To strOptions.Count - 1
                         If intLoop = 0 Then
@@ -1365,7 +1374,6 @@ NextRead:
             For intLoop = 0 To rFDWSv.Count - 1
                 infFDW = rFDWSv(intLoop)
 
-                Dim NpgConn As New NpgsqlConnection
                 Dim infNpgDb As pinfDbSetting = Nothing
                 Dim NpgCmdRef As New NpgsqlCommand
                 Dim strOptRef As List(Of String) = New List(Of String)
@@ -1496,6 +1504,10 @@ SkipCheckTable:
             Call AddLog(strNpgHost & " : " & strNpgDbName, False)
 
         Finally
+            ' A failed query leaves its reader open; the shared connection takes no other command
+            ' until it is closed.
+            If NpgData IsNot Nothing Then NpgData.Close()
+            NpgConn.Dispose()
             NpgCmd.Dispose()
         End Try
 
@@ -1824,7 +1836,7 @@ NextFDWrebild:
             '------------------------------------------------------------
             '2.2.ユーザーマップを定義
             '------------------------------------------------------------
-            strTmp = "-- 2.2.マッピングの作成   : " & pAddLeftSpace(lstNpgFDW.Count, 3) & " 件"
+            strTmp = "-- 2.2.マッピングの作成   : " & pAddLeftSpace(lstNpgMap.Count, 3) & " 件"
             Call AddLog(strTmp, False)
             strSQLs.Add("")
             strSQLs.Add(strTmp)
@@ -1965,10 +1977,10 @@ NextMapRebild:
                     Case mstrFTABLE
                         strTmp = ""
                     Case mstrVIEW
-                        strTmp = "CREATE VIEW " & infNpgSrc.strTableName & " As" & vbCrLf
+                        strTmp = "CREATE VIEW " & infNpgSrc.strSchemaName & "." & infNpgSrc.strTableName & " As" & vbCrLf
                         strTmp = strTmp & " " & infNpgSrc.strDDL
                     Case mstrMVIEW
-                        strTmp = "CREATE MATERIALIZED VIEW " & infNpgSrc.strTableName & " As" & vbCrLf
+                        strTmp = "CREATE MATERIALIZED VIEW " & infNpgSrc.strSchemaName & "." & infNpgSrc.strTableName & " As" & vbCrLf
                         strTmp = strTmp & " " & infNpgSrc.strDDL
                     Case Else
                         strTmp = ""
@@ -2172,7 +2184,8 @@ skip_ErrorLog:
             objW.Close()
 
         Catch ex As Exception
-
+            Call AddLog("PutSQLStringToFile.でエラーがありました. " & ex.Message, False, True)
+            If objW IsNot Nothing Then objW.Close()
         End Try
     End Sub
 End Class

@@ -45,9 +45,10 @@ Public Class ConnectionTests
     <InlineData("127.0.0.1", "", PASSWORD, "DB Name.が未設定です.")>
     <InlineData("localhost", "postgres", PASSWORD, "Host Name.がIPAddressとして正しくありません.")>
     <InlineData("127.0.0.1", "postgres", "wrong", "NPGConnection.でエラーがありました.")>
-    Public Sub Connect_RefusesBadInputOrAFailedLoginWithAMessageAndAnErrorLine(strHost As String, strDb As String, strPassword As String, strMsg As String)
+    <InlineData("127.0.0.1", "postgres", PASSWORD, "NPGConnection.でエラーがありました.", "")>
+    Public Sub Connect_RefusesBadInputOrAFailedLoginWithAMessageAndAnErrorLine(strHost As String, strDb As String, strPassword As String, strMsg As String, Optional strPort As String = "5432")
         Using objForm = OpenForm(), objAnswer As New DialogAnswer(DialogResult.OK)
-            Connect(objForm, strDb, strHost, strPassword)
+            Connect(objForm, strDb, strHost, strPassword, strPort:=strPort)
 
             Assert.Equal(1, objAnswer.Count)
             Assert.Contains("[ERROR] : " & strMsg, LogText(objForm))

@@ -34,7 +34,9 @@ Public Class RebuildTests
 
     <Fact>
     Public Sub ScriptOnly_WritesTheScriptAndLeavesTheDatabase()
-        Seed(IMPORT_TWO)
+        ' fdw_nomap has neither a port option nor a user mapping.
+        Seed(IMPORT_TWO, "CREATE SERVER fdw_nomap FOREIGN DATA WRAPPER postgres_fdw OPTIONS (host '127.0.0.1', dbname 'fdw_remote');" &
+                         "CREATE FOREIGN TABLE fdw_nomap_stock (goods_id int, amount int) SERVER fdw_nomap;")
         Dim objOid As Object = TableOid()
         Directory.CreateDirectory(AppFile("SQL"))
         File.WriteAllText(AppFile("SQL", "old.txt"), "")
@@ -61,8 +63,9 @@ Public Class RebuildTests
         Assert.Contains("postgres_fdw OPTIONS (host '127.0.0.1', dbname 'fdw_remote', port '5432');", strScript)
         Assert.Contains(" CREATE USER MAPPING FOR dormetest" & vbCrLf & " SERVER  fdw_srv" & vbCrLf & " OPTIONS (user 'dormetest', password 'dormetest');", strScript)
         Assert.Contains("IMPORT FOREIGN SCHEMA public" & vbCrLf & " LIMIT TO ( fdw_goods,fdw_orders ) " & vbCrLf & " FROM SERVER fdw_srv" & vbCrLf & " INTO public;", strScript)
-        Assert.Contains("CREATE VIEW v_goods As" & vbCrLf & "  SELECT * FROM fdw_goods;", strScript)
-        Assert.Contains("CREATE VIEW v_goods_orders As" & vbCrLf & "  SELECT g.name,", strScript)
+        Assert.Contains(" LIMIT TO ( fdw_nomap_stock ) " & vbCrLf & " FROM SERVER fdw_nomap", strScript)
+        Assert.Contains("CREATE VIEW public.v_goods As" & vbCrLf & "  SELECT * FROM public.fdw_goods;", strScript)
+        Assert.Contains("CREATE VIEW public.v_goods_orders As" & vbCrLf & "  SELECT g.name,", strScript)
         Assert.Equal(objOid, TableOid())
 
         ' After every rebuild, files older than 90 days leave the SQL folder.
@@ -72,7 +75,9 @@ Public Class RebuildTests
 
     <Fact>
     Public Sub Execute_RebuildsTheObjectsAndVerifiesAFullMatch()
-        Seed(IMPORT_TWO)
+        Seed(IMPORT_TWO, "CREATE SCHEMA sales;" &
+                         "IMPORT FOREIGN SCHEMA public LIMIT TO (fdw_stock) FROM SERVER fdw_srv INTO sales;" &
+                         "CREATE VIEW sales.v_stock AS SELECT * FROM sales.fdw_stock;")
         Dim objOid As Object = TableOid()
 
         Dim strLog As String = RebuildLog(True)
@@ -83,6 +88,7 @@ Public Class RebuildTests
         Assert.NotEqual(objOid, TableOid())
         Assert.Equal(2L, Query("fdw_local", "SELECT COUNT(*) FROM v_goods"))
         Assert.Equal("pen", Query("fdw_local", "SELECT name FROM v_goods_orders WHERE qty = 5"))
+        Assert.Equal(0L, Query("fdw_local", "SELECT COUNT(*) FROM sales.v_stock"))
         Assert.False(Directory.Exists(AppFile("LogErr")) AndAlso Directory.GetFiles(AppFile("LogErr")).Any())
     End Sub
 
@@ -129,7 +135,7 @@ Public Class RebuildTests
         Assert.Equal(1L, Query("fdw_local", "SELECT COUNT(*) FROM v_goods_orders"))
         Dim strErr As String = ReadSjis(Directory.GetFiles(AppFile("LogErr")).Single())
         Assert.Contains("NPGRebildFDWobject", strErr)
-        Assert.Contains(" -> SQL        : CREATE VIEW v_alias As", strErr)
+        Assert.Contains(" -> SQL        : CREATE VIEW public.v_alias As", strErr)
     End Sub
 
     <Fact>

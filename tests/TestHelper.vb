@@ -104,9 +104,10 @@ Module TestHelper
                        Optional ByVal strDb As String = "fdw_local", _
                        Optional ByVal strHost As String = HOST, _
                        Optional ByVal strPassword As String = PASSWORD, _
-                       Optional ByVal strUser As String = USER)
+                       Optional ByVal strUser As String = USER, _
+                       Optional ByVal strPort As String = "5432")
         objForm.txtNpgSQLHostName.Text = strHost
-        objForm.txtNpgSQLPort.Text = "5432"
+        objForm.txtNpgSQLPort.Text = strPort
         objForm.txtNpgSQLUserName.Text = strUser
         objForm.txtNpgSQLPassword.Text = strPassword
         objForm.txtNpgSQLDbName.Text = strDb
