@@ -320,8 +320,8 @@ Public Class frmMain
     End Sub
 
     Private Sub cmdSQL_Click(sender As System.Object, e As System.EventArgs) Handles cmdSQL.Click
-        Dim strPathLog As String = pAdd_PathFileNet(pGetAppPath, "SQL")
-        Call pOpenExplorer(strPathLog)
+        Dim strPathSQL As String = pAdd_PathFileNet(pGetAppPath, "SQL")
+        Call pOpenExplorer(strPathSQL)
     End Sub
 
     Private Sub chkExecuteSQL_CheckedChanged(sender As Object, e As EventArgs) Handles chkExecuteSQL.CheckedChanged
@@ -769,7 +769,7 @@ NextRead:
         NPGChkInput = eRetCode.ok
 
         Dim strNpgHost As String = pIn2String(txtNpgSQLHostName.Text.Trim, False, "", False)
-        Dim strNpgPort As String = pIn2Number(txtNpgSQLPort.Text.Trim)
+        Dim dblNpgPort As Double = pIn2Number(txtNpgSQLPort.Text.Trim)
         Dim strNpgDbName As String = pIn2String(txtNpgSQLDbName.Text.Trim, False, "", False)
         Dim strNpgUsername As String = pIn2String(txtNpgSQLUserName.Text.Trim, False, "", False)
         Dim strNpgPassword As String = pIn2String(txtNpgSQLPassword.Text.Trim, False, "", False)
@@ -780,10 +780,10 @@ NextRead:
             If strNpgHost.Length = 0 Then
                 strMsg = "Host Name.が未設定です."
                 txtNpgSQLHostName.Focus()
-            ElseIf strNpgPort > 99999 And txtNpgSQLPort.Text.Trim.Length > 0 Then
+            ElseIf dblNpgPort > 99999 And txtNpgSQLPort.Text.Trim.Length > 0 Then
                 strMsg = "Port.が正しくありません."
                 txtNpgSQLPort.Focus()
-            ElseIf strNpgPort < 0 And txtNpgSQLPort.Text.Trim.Length > 0 Then
+            ElseIf dblNpgPort < 0 And txtNpgSQLPort.Text.Trim.Length > 0 Then
                 strMsg = "Port.が正しくありません."
                 txtNpgSQLPort.Focus()
             ElseIf strNpgDbName.Length = 0 Then
@@ -824,7 +824,7 @@ NextRead:
         NPGConnection = eRetCode.failed
 
         Dim strNpgHost As String = pIn2String(txtNpgSQLHostName.Text.Trim, False, "", False)
-        Dim strNpgPort As Integer = pIn2Number(txtNpgSQLPort.Text.Trim)
+        Dim intNpgPort As Integer = pIn2Number(txtNpgSQLPort.Text.Trim)
         Dim strNpgUsername As String = pIn2String(txtNpgSQLUserName.Text.Trim, False, "", False)
         Dim strNpgPassword As String = pIn2String(txtNpgSQLPassword.Text.Trim, False, "", False)
         Dim strNpgDbName As String = pIn2String(txtNpgSQLDbName.Text.Trim, False, "", False)
@@ -842,7 +842,7 @@ NextRead:
         strDBlist = strDBlist & vbTab & strNpgUsername
         strDBlist = strDBlist & vbTab & mSPACE10 & strNpgDbName
         strDBlist = strDBlist & vbTab & mSPACE100 & strNpgPassword
-        strDBlist = strDBlist & vbTab & mSPACE100 & strNpgPort.ToString
+        strDBlist = strDBlist & vbTab & mSPACE100 & intNpgPort.ToString
 
         ' These indexes must follow the field order built above. lstDbList_SelectedIndexChanged
         ' and ChkDbListAutoRun split entries on tab and read them by these indexes.
@@ -856,7 +856,7 @@ NextRead:
             ' An empty port box gives port 0, which the builder refuses; the Catch below reports it.
             With NpgConnBuilder
                 .Host = strNpgHost
-                .Port = strNpgPort
+                .Port = intNpgPort
                 .Username = strNpgUsername
                 .Password = strNpgPassword
                 .Database = strNpgDbName
@@ -913,11 +913,11 @@ NextRead:
         Dim infFDW As minfFDWServer = Nothing
         Dim strOption As String = ""
         Dim strOptions() As String = Nothing
-        Dim strOwer As String = txtNpgSQLUserName.Text.Trim
+        Dim strOwner As String = txtNpgSQLUserName.Text.Trim
         Dim strTablelist As New List(Of String)
         Dim strSchemalist As New List(Of String)
         Dim NpgConn As New NpgsqlConnection
-        Dim intExchCount As Integer = 0
+        Dim intFromPos As Integer = 0
 
         Dim NpgCmd As New NpgsqlCommand
         Dim NpgData As NpgsqlDataReader = Nothing
@@ -948,10 +948,10 @@ NextRead:
             NpgData = NpgCmd.ExecuteReader(CommandBehavior.[Default])
 
             If NpgData.HasRows = False Then
-                strOwer = txtNpgSQLUserName.Text.Trim
+                strOwner = txtNpgSQLUserName.Text.Trim
             Else
                 NpgData.Read()
-                strOwer = pIn2String(NpgData("owner"), False, "", False)
+                strOwner = pIn2String(NpgData("owner"), False, "", False)
             End If
 
             NpgData.Close()
@@ -1064,7 +1064,7 @@ NextRead:
                     Call pAddListBoxItem(strRedData, lstObject, False, False, True, False, False, False, True)
 
                     ' strDbOwner is the database owner read at the start, the same for every row.
-                    infObj.strDbOwner = strOwer
+                    infObj.strDbOwner = strOwner
 
                     rinfObj.Add(infObj)
                     intCntView = intCntView + 1
@@ -1139,7 +1139,7 @@ NextRead:
                             & infObj.strTableName
                     Call pAddListBoxItem(strRedData, lstObject, False, False, True, False, False, False, True)
 
-                    infObj.strDbOwner = strOwer
+                    infObj.strDbOwner = strOwner
                     rinfObj.Add(infObj)
                     intCntMView = intCntMView + 1
                 End While
@@ -1205,7 +1205,7 @@ NextRead:
                             & infObj.strTableName
                     Call pAddListBoxItem(strRedData, lstObject, False, False, True, False, False, False, True)
 
-                    infObj.strDbOwner = strOwer
+                    infObj.strDbOwner = strOwner
                     rinfObj.Add(infObj)
                     intCntTbl = intCntTbl + 1
                     ' Lowercased names, used for the SELECT * substitution search below, and
@@ -1239,8 +1239,8 @@ NextRead:
                     ' name found as a substring wins, checked in the schema/name order of the
                     ' table query, lowercase and without schema. The view body then becomes "
                     ' SELECT * FROM <schema>.<name>;".
-                    intExchCount = strOption.IndexOf(" from ")
-                    strOption = strOption.Substring(intExchCount)
+                    intFromPos = strOption.IndexOf(" from ")
+                    strOption = strOption.Substring(intFromPos)
                     For intLoop01 = 0 To strTablelist.Count - 1
                         If strOption.IndexOf(strTablelist(intLoop01)) = -1 Then Continue For
                         infObj.strDDL = " SELECT * FROM " & strSchemalist(intLoop01) & "." & strTablelist(intLoop01) & ";"
@@ -1353,7 +1353,7 @@ NextRead:
 
                     infFDW.strUserInfo = strOption
 
-                    infFDW.strDbOwner = strOwer
+                    infFDW.strDbOwner = strOwner
 
                     rFDWSv.Add(infFDW)
                 End While
@@ -1474,13 +1474,13 @@ SkipCheckTable:
             Call AddLog("", False)
             ' Owner and login user are compared ignoring case. A difference is logged as [INFO]
             ' only.
-            If strOwer.ToLower = txtNpgSQLUserName.Text.Trim.ToLower Then
+            If strOwner.ToLower = txtNpgSQLUserName.Text.Trim.ToLower Then
                 Call AddLog(" DB Owner と DB Userは同じです.", False)
             Else
                 strRedData = mSPACE02 + "[INFO]  :  DB Owner と DB Userが違います."
                 Call pAddListBoxItem(strRedData, lstLog, False, False, True, False, False, False, True)
             End If
-            Call AddLog(" DB Owner        : " & strOwer, False)
+            Call AddLog(" DB Owner        : " & strOwner, False)
             Call AddLog(" DB User         : " & txtNpgSQLUserName.Text.Trim, False)
 
             Call AddLog("", False)
