@@ -133,9 +133,9 @@ Public Class frmMain
 
                 For intLoop = 1 To strArgs.Length - 1
                     If intLoop = 1 Then
-                        strParaAll = " " & strArgs(intLoop).ToString
+                        strParaAll = " " & strArgs(intLoop)
                     Else
-                        strParaAll = strParaAll & " " & strArgs(intLoop).ToString
+                        strParaAll = strParaAll & " " & strArgs(intLoop)
                     End If
 
                     strArg = strArgs(intLoop).ToUpper
@@ -268,7 +268,7 @@ Public Class frmMain
         pRetVal = NPGGetFDWobject(infObj, FDWSv)
 
         If pRetVal <> eRetCode.failed Then
-            Dim intRet As MsgBoxResult = MsgBoxResult.No
+            Dim intRet As DialogResult = DialogResult.No
             Dim strMessage As String = ""
 
             If chkExecuteSQL.Checked = False Then
@@ -289,9 +289,7 @@ Public Class frmMain
 
             intRet = MessageBox.Show(Me, strMessage, "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
-            ' MessageBox.Show returns DialogResult. DialogResult.No and MsgBoxResult.No share the
-            ' value 7, so this comparison works across the two enums.
-            If intRet <> MsgBoxResult.No Then
+            If intRet <> DialogResult.No Then
                 Call pShowMessageLabel(Me, lblMessage, True, "FDW.再構築中です...", 3)
                 pRetVal = NPGRebildFDWobject(infObj, FDWSv)
             End If
